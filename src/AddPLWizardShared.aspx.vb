@@ -691,12 +691,12 @@ Partial Class passwords_shared_addplwizardshared
         End If
     End Sub
 
-    Public Sub CancelButton_Click()
+    Public Sub CancelButton_Click() Handles RadWizard1.CancelButtonClick
         Dim sbScriptManager As String = "CancelButtonClicked();"
         ScriptManager.RegisterStartupScript(Me, Me.GetType, "CloseWindow2", sbScriptManager.ToString(), True)
     End Sub
 
-    Public Sub NextButton_Click()
+    Public Sub NextButton_Click() Handles RadWizard1.NextButtonClick
         ' A blank name is reported on the summary step only. FinishButton_Click checks it again
         ' before saving.
         If PasswordList.Text = "" Then
@@ -767,7 +767,7 @@ Partial Class passwords_shared_addplwizardshared
         ScriptManager.RegisterStartupScript(Me, Me.GetType, "SettingSaved", sbScriptManager.ToString(), True)
     End Sub
 
-    Public Sub FinishButton_Click()
+    Public Sub FinishButton_Click() Handles RadWizard1.FinishButtonClick
         ' Nothing is saved while the name is blank. The user gets an alert and the wizard stays
         ' open.
         If PasswordList.Text = "" Then
