@@ -41,7 +41,7 @@ MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$ROOT/src" /socket=tc
 echo $! > "$SITE/fastcgi.pid"
 nginx -c "$SITE/nginx.conf" -p "$SITE"
 for i in $(seq 60); do
-    curl -s -o /dev/null "http://127.0.0.1:$PORT/SignIn.axd" && break
+    curl -sf -o /dev/null "http://127.0.0.1:$PORT/SignIn.axd" && break
     sleep 1
 done
 echo "Site started: sign in at http://127.0.0.1:$PORT/SignIn.axd?UserID=admin&ReturnUrl=/AddPLWizardShared.aspx"
