@@ -131,6 +131,11 @@ Public Class Browser
         Return String.Join(",", texts.Select(Function(t) Array.IndexOf(Items(id), t)))
     End Function
 
+    ''' <summary>Chooses these items of a combo or list box, posting the page back.</summary>
+    Public Sub Choose(id As String, ParamArray texts As String())
+        Post(id, IndexOf(id, texts))
+    End Sub
+
     Public Function ItemDisabled(id As String, text As String) As Boolean
         Return OptionTags(id).First(Function(o) o.Text = text).Tag.Contains("disabled")
     End Function

@@ -111,7 +111,7 @@ Public Class WizardTests
 
         Sql("UPDATE SystemSettings SET Value = 'V' WHERE Setting = 'NewPasswordListPermissions'")
         page = New Browser("rita")
-        page.Post("Sites", page.IndexOf("Sites", "Remote"))
+        page.Choose("Sites", "Remote")
         page.Post("ViewPasswordsAccessListBox", "0", "RevokeViewButton", "<")
         Assert.Empty(page.Items("ViewPasswordsAccessListBox"))
         Assert.Empty(page.Items("SearchResultsListBox"))
@@ -136,7 +136,7 @@ Public Class WizardTests
         Assert.Equal({"Rita Remote"}, page.Items("SearchResultsListBox"))
         Assert.False(page.Enabled("GrantModifyButton"))
         Assert.False(page.Enabled("RevokeListAdminButton"))
-        page.Post("Sites", page.IndexOf("Sites", "Internal"))
+        page.Choose("Sites", "Internal")
         Assert.True(page.Enabled("GrantModifyButton"))
         Assert.True(page.Enabled("RevokeListAdminButton"))
     End Sub
@@ -144,19 +144,19 @@ Public Class WizardTests
     <Fact>
     Public Sub ChooseIcon_ShowsItOrHidesThePreview()
         Dim page As New Browser()
-        page.Post("ImageComboBox", page.IndexOf("ImageComboBox", "key.png"))
+        page.Choose("ImageComboBox", "key.png")
         Assert.Contains("images/LookupImages/key.png", page.Tag("NodeImage"))
-        page.Post("ImageComboBox", page.IndexOf("ImageComboBox", "No image"))
+        page.Choose("ImageComboBox", "No image")
         Assert.Equal("", page.Tag("NodeImage"))
     End Sub
 
     <Fact>
     Public Sub ChooseTemplate_TakesItsIconAndDescription()
         Dim page As New Browser()
-        page.Post("CopyTemplate", page.IndexOf("CopyTemplate", "Server Template"))
+        page.Choose("CopyTemplate", "Server Template")
         Assert.Equal("server.png", page.Selected("ImageComboBox"))
         Assert.Equal("No description specified", page.Text("TemplateDescription"))
-        page.Post("CopyTemplate", page.IndexOf("CopyTemplate", "Standard Password List"))
+        page.Choose("CopyTemplate", "Standard Password List")
         Assert.Equal("The default settings for a new Password List", page.Text("TemplateDescription"))
     End Sub
 
