@@ -190,6 +190,7 @@ Public Class WizardTests
 
     <Fact>
     Public Sub Finish_SavesTheListItsAccessAndItsPlaceInTheTree()
+        Sql("INSERT INTO PasswordLists (PasswordListID, PasswordList) VALUES (120, 'Archive')") ' so the new ID has several digits to encode
         Dim topID As Long = Folder("Infrastructure", 0)
         Dim folderID As Long = Folder("Web", topID)
         Dim page As New Browser()
