@@ -36,7 +36,7 @@ http {
     }
 }
 CONF
-MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$ROOT/src" /socket=tcp:127.0.0.1:$FASTCGI_PORT \
+nohup fastcgi-mono-server4 /applications=/:"$ROOT/src" /socket=tcp:127.0.0.1:$FASTCGI_PORT \
     > "$SITE/fastcgi.log" 2>&1 &
 echo $! > "$SITE/fastcgi.pid"
 nginx -c "$SITE/nginx.conf" -p "$SITE"
