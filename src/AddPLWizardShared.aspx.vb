@@ -230,7 +230,9 @@ Partial Class passwords_shared_addplwizardshared
     Protected Sub ViewDetailsButton_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles ViewDetailsButton.Click
         ' This expects a selected search result that carries a SecurityGroupID attribute. Only
         ' security-group results have one, and the button is enabled only in group search mode.
-        Session("SecurityGroupID") = SearchResultsListBox.SelectedItem.Attributes("SecurityGroupID")
+        If SearchResultsListBox.SelectedItem IsNot Nothing Then
+            Session("SecurityGroupID") = SearchResultsListBox.SelectedItem.Attributes("SecurityGroupID")
+        End If
     End Sub
 
     Public Sub QueryUserAccounts(ByVal strSearchResultsListBox As String)
@@ -480,16 +482,21 @@ Partial Class passwords_shared_addplwizardshared
             RevokeListAdminButton.Enabled = False
             RevokeListAdminButton.ToolTip = "Remote Site Location Users are only allowed View access."
         Else
-            GrantModifyButton.Enabled = True
+            ' Only what Page_Load enabled comes back: nothing while permissions are inherited, and
+            ' no Admin grant or revoke with View or Modify as the default.
+            Dim blnEditable As Boolean = Session("InheritingPermissions") <> "True"
+            Dim blnAdminAllowed As Boolean = blnEditable AndAlso Session("NewPasswordListPermissions") <> "V" AndAlso Session("NewPasswordListPermissions") <> "M"
+
+            GrantModifyButton.Enabled = blnEditable
             GrantModifyButton.ToolTip = ""
 
-            GrantListAdminButton.Enabled = True
+            GrantListAdminButton.Enabled = blnAdminAllowed
             GrantListAdminButton.ToolTip = ""
 
-            RevokeModifyButton.Enabled = True
+            RevokeModifyButton.Enabled = blnEditable
             RevokeModifyButton.ToolTip = ""
 
-            RevokeListAdminButton.Enabled = True
+            RevokeListAdminButton.Enabled = blnAdminAllowed
             RevokeListAdminButton.ToolTip = ""
         End If
 
@@ -538,7 +545,7 @@ Partial Class passwords_shared_addplwizardshared
                 ' SelectCustomImageType and CopyTemplate_SelectedIndexChanged can match icons by
                 ' URL. The "~/images/bullet_key.png" default never matches an entry in the image
                 ' combo.
-                rcbi.ImageUrl = "/images/LookupImages/" & drNewRow("ImageFileName").ToString()
+                rcbi.ImageUrl = "/images/LookupImages/" & drNewRow("ImageFileName").ToString().ToLower()
             End If
 
             CopyTemplate.Items.Insert(counter, rcbi)
@@ -571,7 +578,7 @@ Partial Class passwords_shared_addplwizardshared
                 If drNewRow("ImageFileName").ToString() = "" Then
                     radcomboboxitem_Standard.ImageUrl = "~/images/bullet_key.png"
                 Else
-                    radcomboboxitem_Standard.ImageUrl = "/images/LookupImages/" & drNewRow("ImageFileName").ToString()
+                    radcomboboxitem_Standard.ImageUrl = "/images/LookupImages/" & drNewRow("ImageFileName").ToString().ToLower()
                 End If
 
                 CopyTemplate.Items.Insert(counter, radcomboboxitem_Standard)
@@ -609,10 +616,9 @@ Partial Class passwords_shared_addplwizardshared
             ' With no template value, no image is selected and NodeImage keeps whatever
             ' PopulateImageComboBox set.
             If Not radTemplateValue = "" Then
-                ' Matching is an exact string comparison of ImageUrl. Template URLs use the raw
-                ' ImageFileName, but PopulateImageComboBox lower-cases file names. So a template
-                ' stored as "Server.PNG" gives "/images/LookupImages/Server.PNG", which never
-                ' equals "/images/LookupImages/server.png", and no icon is selected.
+                ' Matching is an exact string comparison of ImageUrl. Template URLs lower-case the
+                ' ImageFileName, as PopulateImageComboBox does, so a template stored as
+                ' "Server.PNG" matches "/images/LookupImages/server.png".
                 If ImageComboBox.Items(x).ImageUrl = CopyTemplate.SelectedItem.ImageUrl Then
                     ImageComboBox.Items(x).Selected = True
                     If ImageComboBox.SelectedValue = "" Then
@@ -743,6 +749,7 @@ Partial Class passwords_shared_addplwizardshared
                 ImageComboBox.Items(x).Selected = True
                 ImageComboBox.Width = "430"
                 NodeImage.ImageUrl = ImageComboBox.SelectedItem.ImageUrl
+                NodeImage.Visible = True
                 Exit For
             End If
         Next

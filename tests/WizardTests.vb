@@ -124,6 +124,8 @@ Public Class WizardTests
         page.Post("SearchForRadioButton", "Security Group")
         Assert.Empty(page.Items("SearchResultsListBox"))
         Assert.True(page.Enabled("ViewDetailsButton"))
+        page.Post("ViewDetailsButton.x", "1", "ViewDetailsButton.y", "1") ' with no result chosen
+        Assert.Equal("Add Shared Password List Wizard", page.Text("TitleLabel"))
         page.Post("SearchForRadioButton", "User")
         Assert.False(page.Enabled("ViewDetailsButton"))
     End Sub
@@ -139,6 +141,18 @@ Public Class WizardTests
         page.Choose("Sites", "Internal")
         Assert.True(page.Enabled("GrantModifyButton"))
         Assert.True(page.Enabled("RevokeListAdminButton"))
+
+        Sql("UPDATE SystemSettings SET Value = 'M' WHERE Setting = 'NewPasswordListPermissions'")
+        page = New Browser("rita")
+        page.Choose("Sites", "Remote")
+        page.Choose("Sites", "Internal")
+        Assert.True(page.Enabled("GrantModifyButton"))
+        Assert.False(page.Enabled("GrantListAdminButton"))
+
+        page = New Browser("rita", "&ParentNodeID=" & Folder("Inherited by Rita", 0) & "&InheritingPermissions=True")
+        page.Choose("Sites", "Remote")
+        page.Choose("Sites", "Internal")
+        Assert.False(page.Enabled("GrantModifyButton"))
     End Sub
 
     <Fact>
