@@ -660,20 +660,20 @@ Partial Class passwords_shared_addplwizardshared
                 ' Text and value are lower-cased. The value later saved through
                 ' ImageComboBox.SelectedValue in FinishButton_Click is therefore the lower-case
                 ' file name.
-                rcbi.Text = objFI.Name.ToString().ToLower()
-                rcbi.Value = objFI.Name.ToString().ToLower()
+                rcbi.Text = objFI.Name.ToLower()
+                rcbi.Value = objFI.Name.ToLower()
 
                 '' Required to select the My Passwords in the combo box if found
                 'Compare the Values
-                If (strImageFileName.ToString().ToLower() = objFI.Name.ToString().ToLower()) Then
+                If (strImageFileName.ToLower() = objFI.Name.ToLower()) Then
                     rcbi.Selected = True
-                    NodeImage.ImageUrl = "/images/LookupImages/" + objFI.Name.ToString().ToLower()
+                    NodeImage.ImageUrl = "/images/LookupImages/" + objFI.Name.ToLower()
                     blnImageFileNameFound = True
                 Else
                     rcbi.Selected = False
                 End If
 
-                rcbi.ImageUrl = "/images/LookupImages/" + objFI.Name.ToString().ToLower()
+                rcbi.ImageUrl = "/images/LookupImages/" + objFI.Name.ToLower()
                 ImageComboBox.Items.Insert(counter, rcbi)
                 counter = counter + 1
             End If
@@ -699,7 +699,7 @@ Partial Class passwords_shared_addplwizardshared
 
     Public Sub CancelButton_Click() Handles RadWizard1.CancelButtonClick
         Dim sbScriptManager As String = "CancelButtonClicked();"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType, "CloseWindow2", sbScriptManager.ToString(), True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType, "CloseWindow2", sbScriptManager, True)
     End Sub
 
     Public Sub NextButton_Click() Handles RadWizard1.NextButtonClick
@@ -771,7 +771,7 @@ Partial Class passwords_shared_addplwizardshared
         End If
 
         Dim sbScriptManager As String = "displayPopupMessage('Setting Successfully Saved...');"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType, "SettingSaved", sbScriptManager.ToString(), True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType, "SettingSaved", sbScriptManager, True)
     End Sub
 
     Public Sub FinishButton_Click() Handles RadWizard1.FinishButtonClick
@@ -857,7 +857,7 @@ Partial Class passwords_shared_addplwizardshared
             ' The script receives the new ID and the value returned by XOREncryption. The ID is an
             ' Integer, so only digits are added to the script from it.
             Dim sScript = "PasswordListSaved(" & PasswordListID & ", '" & Decrypted & "');"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType, "CloseWindow", sScript.ToString(), True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "CloseWindow", sScript, True)
         End If
     End Sub
 
