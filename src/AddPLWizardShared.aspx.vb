@@ -178,7 +178,7 @@ Partial Class passwords_shared_addplwizardshared
 #Region "People Picker"
 
     Public Sub QuerySites()
-        Dim rlbi As RadComboBoxItem
+        Dim rcbi_Internal As RadComboBoxItem
         Dim dt As DataTable
         Dim dr As DataRow
         Dim rcbi As RadComboBoxItem
@@ -207,12 +207,12 @@ Partial Class passwords_shared_addplwizardshared
         End If
 
         ' Select the first item in the list, which should be your local Site
-        rlbi = New RadComboBoxItem()
-        rlbi.Text = "Internal"
-        rlbi.Value = "0"
+        rcbi_Internal = New RadComboBoxItem()
+        rcbi_Internal.Text = "Internal"
+        rcbi_Internal.Value = "0"
         ' Inserting at index 0 after the loop keeps "Internal" (value "0") ahead of any remote
         ' site added above.
-        Sites.Items.Insert(0, rlbi)
+        Sites.Items.Insert(0, rcbi_Internal)
         Sites.DataBind()
     End Sub
 
@@ -698,8 +698,8 @@ Partial Class passwords_shared_addplwizardshared
     End Sub
 
     Public Sub CancelButton_Click() Handles RadWizard1.CancelButtonClick
-        Dim sbScriptManager As String = "CancelButtonClicked();"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType, "CloseWindow2", sbScriptManager, True)
+        Dim strScript As String = "CancelButtonClicked();"
+        ScriptManager.RegisterStartupScript(Me, Me.GetType, "CloseWindow2", strScript, True)
     End Sub
 
     Public Sub NextButton_Click() Handles RadWizard1.NextButtonClick
@@ -770,8 +770,8 @@ Partial Class passwords_shared_addplwizardshared
             UpdatePasswordListWizardSetting(True)
         End If
 
-        Dim sbScriptManager As String = "displayPopupMessage('Setting Successfully Saved...');"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType, "SettingSaved", sbScriptManager, True)
+        Dim strScript As String = "displayPopupMessage('Setting Successfully Saved...');"
+        ScriptManager.RegisterStartupScript(Me, Me.GetType, "SettingSaved", strScript, True)
     End Sub
 
     Public Sub FinishButton_Click() Handles RadWizard1.FinishButtonClick
@@ -852,11 +852,11 @@ Partial Class passwords_shared_addplwizardshared
             ' Needs to be XOR Encryption, as to decrypt, the password parameter needs to be passed back to the StartBuildingPasswordTree(), which is an XOR Encrypted value.
             ' The AES Encryption Key can change at anytime, which would result into a Startup Script being intrusive as a trust message for the user, asking to allow the Startup Script to run.  There
             ' a Group Policy option to turn off this trust message, but this GP wont be set in all situations.
-            Dim Decrypted As String = Passwordstate.Crypto.XOREncryption("9119", PasswordListID)
+            Dim EncryptedPasswordListID As String = Passwordstate.Crypto.XOREncryption("9119", PasswordListID)
 
             ' The script receives the new ID and the value returned by XOREncryption. The ID is an
             ' Integer, so only digits are added to the script from it.
-            Dim sScript = "PasswordListSaved(" & PasswordListID & ", '" & Decrypted & "');"
+            Dim sScript = "PasswordListSaved(" & PasswordListID & ", '" & EncryptedPasswordListID & "');"
             ScriptManager.RegisterStartupScript(Me, Me.GetType, "CloseWindow", sScript, True)
         End If
     End Sub
