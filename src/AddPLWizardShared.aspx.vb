@@ -240,7 +240,6 @@ Partial Class passwords_shared_addplwizardshared
         ' on as an empty search string.
         If SearchTextBox.Text <> "" Then
 
-            Dim strDisplayName As String = ""
             Dim strSearchString As String = ""
             Dim dt As New DataTable
             Dim dr As DataRow
@@ -307,7 +306,6 @@ Partial Class passwords_shared_addplwizardshared
 
     Public Sub QuerySecurityGroups()
         If SearchTextBox.Text <> "" Then
-            Dim strDisplayName As String = ""
             Dim strSearchValue As String = ""
             Dim dt As New DataTable
             Dim dr As DataRow
