@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>One test a job of the wizard, then the rules those jobs rest on; each drives the started site.</summary>
+''' <summary>The wizard's tests, each driving the started site: one for each thing it does, then the rules those rest on.</summary>
 Public Class WizardTests
     Public Sub New()
         EnsureStarted()
